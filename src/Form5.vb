@@ -95,7 +95,6 @@ Public Class Form5
 
     End Class
 
-    <DllImport("KERNEL32.DLL", CharSet:=CharSet.Auto)> _
     Public Shared Function GetPrivateProfileString(ByVal lpAppName As String, _
                                                   ByVal lpKeyName As String, _
                                                   ByVal lpDefault As String, _
@@ -103,19 +102,20 @@ Public Class Form5
                                                   ByVal nSize As Int32, _
                                                   ByVal lpFileName As String) _
                                                   As Int32
+        Return Kernel32.GetPrivateProfileString(lpAppName, lpKeyName, lpDefault, lpReturnedString, nSize, lpFileName)
     End Function
 
-    <System.Runtime.InteropServices.DllImport("KERNEL32.DLL")> _
     Public Shared Function WritePrivateProfileString _
         (ByVal lpAppName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
+        Return Kernel32.WritePrivateProfileString(lpAppName, lpKeyName, lpString, lpFileName)
     End Function
 
-    <DllImport("KERNEL32.DLL", CharSet:=CharSet.Auto)> _
     Public Shared Function GetPrivateProfileInt(ByVal lpAppName As String, _
                                                 ByVal lpKeyName As String, _
                                                 ByVal nDefault As Int32, _
                                                 ByVal lpFileName As String) _
                                                 As Int32
+        Return Kernel32.GetPrivateProfileInt(lpAppName, lpKeyName, nDefault, lpFileName)
     End Function
 
     <DllImport("KERNEL32.DLL", EntryPoint:="GetPrivateProfileSection", CharSet:=CharSet.Auto)> _
