@@ -73,7 +73,7 @@ Public Class Form5Tests
             ClickCell(form, 0, 1)
             Assert.Equal(True, grid(0, 1).Value)
             Dim selected As Component2 = form.swModel.SelectionManager.GetSelectedObject6(1, -1)
-            Assert.Equal("Frame-1@Assem1/Shaft-1@Frame", selected.GetSelectByIDString())
+            Assert.Equal(grid(4, 1).Value, selected.GetSelectByIDString())
             ClickCell(form, 0, 1)
             Assert.Equal(False, grid(0, 1).Value)
 
@@ -138,17 +138,20 @@ Public Class Form5Tests
     End Sub
 
     <Fact>
-    Public Sub Apply_AnsweredNoOrWithoutChange_ChangesNoPart()
+    Public Sub Apply_OnlyCheckedChangedRows_AndNoneOnNo()
         Using session As New Session()
             Dim form As Form5 = session.Open()
+            ClickCell(form, 0, 0)
             form.Button2.PerformClick()
             Assert.Equal("材料の変更がありません。", session.Messages.Last())
 
             ClickCell(form, 0, 1)
             form.ComboBox2.Text = "SUS304"
+            ClickCell(form, 0, 0)
             session.Answer = DialogResult.No
             form.Button2.PerformClick()
-            Assert.StartsWith("Shaft.SLDPRT = SUS304", session.Messages.Last())
+            Assert.StartsWith("Shaft.SLDPRT = SUS304" & vbCrLf & "上記の部品の材料を変更しますか？", session.Messages.Last())
+            Assert.Equal({"Default|AISI 1020|"}, File.ReadAllLines(Path.Combine(session.Folder, "Bracket.SLDPRT")))
             Assert.Equal({"Short|SUS304|", "Long||"}, File.ReadAllLines(Path.Combine(session.Folder, "Shaft.SLDPRT")))
             Assert.False(form.IsDisposed)
         End Using
