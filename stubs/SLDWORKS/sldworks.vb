@@ -56,12 +56,12 @@ Namespace SolidWorks.Interop.sldworks
         End Sub
 
         Friend Shared Function Open(ByVal path As String) As ModelDoc2
-            If System.IO.Path.GetExtension(path).ToUpperInvariant() = ".SLDASM" Then Return New AssemblyDoc(path)
+            If IsAssembly(path) Then Return New AssemblyDoc(path)
             Return New ModelDoc2(path)
         End Function
 
-        Friend Function IsAssembly() As Boolean
-            Return System.IO.Path.GetExtension(_path).ToUpperInvariant() = ".SLDASM"
+        Friend Shared Function IsAssembly(ByVal path As String) As Boolean
+            Return System.IO.Path.GetExtension(path).ToUpperInvariant() = ".SLDASM"
         End Function
 
         Public Function GetPathName() As String
@@ -69,12 +69,12 @@ Namespace SolidWorks.Interop.sldworks
         End Function
 
         Public Shadows Function [GetType]() As Integer
-            Return If(IsAssembly(), swDocumentTypes_e.swDocASSEMBLY, swDocumentTypes_e.swDocPART)
+            Return If(IsAssembly(_path), swDocumentTypes_e.swDocASSEMBLY, swDocumentTypes_e.swDocPART)
         End Function
 
         Private Function ConfigurationLines() As List(Of String())
             Dim result As New List(Of String())
-            If IsAssembly() Then Return result
+            If IsAssembly(_path) Then Return result
             For Each line As String In File.ReadAllLines(_path)
                 If line.Trim() <> "" Then result.Add(line.Split("|"c))
             Next
@@ -188,7 +188,7 @@ Namespace SolidWorks.Interop.sldworks
         Friend Function Children() As Component2()
             If _children Is Nothing Then
                 Dim found As New List(Of Component2)
-                If System.IO.Path.GetExtension(_path).ToUpperInvariant() = ".SLDASM" Then
+                If ModelDoc2.IsAssembly(_path) Then
                     For Each line As String In File.ReadAllLines(_path)
                         If line.Trim() = "" Then Continue For
                         Dim fields As String() = line.Split("|"c)
