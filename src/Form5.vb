@@ -298,10 +298,10 @@ Public Class Form5
 
             Dim CcList As New System.Text.StringBuilder(1024)
 
-            ' An empty DataBasePath falls back to the first database SOLIDWORKS reports. The
-            ' buffer holds up to 1024 characters.
+            ' An empty DataBasePath, or one whose file no longer exists, falls back to the first
+            ' database SOLIDWORKS reports. The buffer holds up to 1024 characters.
             Me.GetPrivateProfileString("MaterialDialog", "DataBasePath", "", CcList, CcList.Capacity, iniFile)
-            If CcList.ToString = "" Then
+            If CcList.ToString = "" OrElse Not System.IO.File.Exists(CcList.ToString) Then
                 MyDBName = System.IO.Path.GetFileNameWithoutExtension(vMatDBarr(0))
                 MyDBPath = vMatDBarr(0)
             Else
@@ -442,6 +442,10 @@ Public Class Form5
             End If
 
         Catch ex As Exception
+            MessageBox.Show("実行が出来ません。" & vbCrLf & ex.Message, _
+                            "アセンブリ材料編集", MessageBoxButtons.OK, _
+                            MessageBoxIcon.Warning)
+            Me.Close()
         End Try
 
     End Sub
@@ -810,7 +814,8 @@ Public Class Form5
 
             End If
         Catch ex As Exception
-
+            MessageBox.Show("材料の変更に失敗しました。" & vbCrLf & ex.Message, "アセンブリ材料編集", MessageBoxButtons.OK, _
+                   MessageBoxIcon.Error)
         End Try
     End Sub
 

@@ -41,6 +41,13 @@ Public Class Form5Tests
             Assert.Equal({"Plastics", "Metals"}, form.ComboBox1.Items.Cast(Of Object).Select(Function(item) item.ToString()))
             Assert.Equal("Plastics", form.ComboBox1.Text)
         End Using
+        ' A saved library that no longer exists gives way to the first one that SOLIDWORKS reports.
+        Using session As New Session()
+            File.WriteAllLines(Session.IniFile, {"[MaterialDialog]", "DataBasePath=" & session.LibraryPath("moved", "Old")})
+            Dim form As Form5 = session.Open()
+            Assert.Equal({"Metals", "Plastics"}, form.ComboBox1.Items.Cast(Of Object).Select(Function(item) item.ToString()))
+            Assert.Equal({"AISI 1020", "SUS304"}, form.ComboBox2.Items.Cast(Of String))
+        End Using
     End Sub
 
     <Fact>
