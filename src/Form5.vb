@@ -142,8 +142,6 @@ Public Class Form5
         End If
 
         Try
-            Dim i As Integer = 0
-
             ''app.exeのパスの取得
             AppPath = System.IO.Path.GetDirectoryName( _
                 System.Reflection.Assembly.GetExecutingAssembly.Location)
@@ -162,43 +160,27 @@ Public Class Form5
             ' GetPrivateProfileInt returns the given default when a key is missing. A fresh
             ' Setup.ini therefore opens the window at 50,50 with size 498x438 and column widths
             ' 20/150/150/150.
-            i = Me.GetPrivateProfileInt("MaterialDialog", "Width0", 20, _
+            ColumnHead0 = GetPrivateProfileInt("MaterialDialog", "Width0", 20, _
             Me.iniFile)
-            ColumnHead0 = i
-            i = 0
-            i = Me.GetPrivateProfileInt("MaterialDialog", "Width1", 150, _
+            ColumnHead1 = GetPrivateProfileInt("MaterialDialog", "Width1", 150, _
             Me.iniFile)
-            ColumnHead1 = i
-            i = 0
-            i = Me.GetPrivateProfileInt("MaterialDialog", "Width2", 150, _
+            ColumnHead2 = GetPrivateProfileInt("MaterialDialog", "Width2", 150, _
             Me.iniFile)
-            ColumnHead2 = i
-            i = 0
-            i = Me.GetPrivateProfileInt("MaterialDialog", "Width3", 150, _
+            ColumnHead3 = GetPrivateProfileInt("MaterialDialog", "Width3", 150, _
             Me.iniFile)
-            ColumnHead3 = i
             '位置の取得
             '左上x
-            i = 0
-            i = Me.GetPrivateProfileInt("MaterialDialog", "Left", 50, _
+            Loc_X = GetPrivateProfileInt("MaterialDialog", "Left", 50, _
             Me.iniFile)
-            Loc_X = i
             '左上y
-            i = 0
-            i = Me.GetPrivateProfileInt("MaterialDialog", "Top", 50, _
+            Loc_Y = GetPrivateProfileInt("MaterialDialog", "Top", 50, _
             Me.iniFile)
-            Loc_Y = i
             '幅
-            i = 0
-            i = Me.GetPrivateProfileInt("MaterialDialog", "frmWidth", 498, _
+            Loc_Width = GetPrivateProfileInt("MaterialDialog", "frmWidth", 498, _
             Me.iniFile)
-            Loc_Width = i
             '高さ
-            i = 0
-            i = Me.GetPrivateProfileInt("MaterialDialog", "frmHeight", 438, _
+            Loc_Height = GetPrivateProfileInt("MaterialDialog", "frmHeight", 438, _
             Me.iniFile)
-            Loc_Height = i
-            i = 0
 
         Catch ex As Exception
             MessageBox.Show("iniファイル内の[MaterialDialog]記述内容を確認して下さい。", _
@@ -300,7 +282,7 @@ Public Class Form5
 
             ' An empty DataBasePath, or one whose file no longer exists, falls back to the first
             ' database SOLIDWORKS reports. The buffer holds up to 1024 characters.
-            Me.GetPrivateProfileString("MaterialDialog", "DataBasePath", "", CcList, CcList.Capacity, iniFile)
+            GetPrivateProfileString("MaterialDialog", "DataBasePath", "", CcList, CcList.Capacity, iniFile)
             If CcList.ToString = "" OrElse Not System.IO.File.Exists(CcList.ToString) Then
                 MyDBName = System.IO.Path.GetFileNameWithoutExtension(vMatDBarr(0))
                 MyDBPath = vMatDBarr(0)
@@ -341,7 +323,6 @@ Public Class Form5
 
         ''2.追記 ComboBox1の重複チェック
         Dim t As New HashSet(Of String)()
-        Dim f As Boolean = True
 
         ' Names are file names without extension. Two libraries with the same file name in
         ' different folders therefore stop the tool, even though their paths differ.
@@ -358,18 +339,14 @@ Public Class Form5
 
         ''5.選択項目の部品を表示
         '' -----------------------アセンブリ判定-------------------
-        Dim DBPATH As String
-
         ''追記6.FM-Configuration
 
-        DBPATH = Nothing
         swModel = swApp.ActiveDoc
         swFeatMgr = swModel.FeatureManager
         swFeats = swFeatMgr.GetFeatures(False)
         FeatLength = swFeats.length
 
         Dim CompSpp As Boolean = False
-        Dim CompSpName As String
         Dim CompSppArray As New ArrayList
         Dim swConfMgr As ConfigurationManager
         Dim swConf As Configuration
@@ -761,15 +738,7 @@ Public Class Form5
         '材料名を変更するには?
         'https://forum.solidworks.com/thread/87439
         'How to change particular configuration material of an assembly in Solidworks API
-        Dim NewMat As New List(Of String)
-        For i As Integer = 0 To plist.Count - 1
-            ''材料名がわかればDBパスは取れる。
-            NewMat.Add(plist(i))
-
-        Next
-
         Dim boolstatus As Boolean = Nothing
-        Dim nameMat As String = Nothing
         Try
 
             ' Selection is cleared before each pick so GetSelectedObject6(1, -1) returns that
@@ -779,20 +748,17 @@ Public Class Form5
                 For i As Integer = 0 To VarNames.Count - 1
                     swModel.ClearSelection()
 
-                    nameMat = SelectByIDStr(i)
-
                     boolstatus = swModel.Extension.SelectByID2(SelectByIDStr(i), _
                     "COMPONENT", 0.0, 0.0, 0.0, False, 0, Nothing, 0)
 
 
                     Dim swSelMgr As SelectionMgr = swModel.SelectionManager
                     Dim SelObject As Object = swSelMgr.GetSelectedObject6(1, -1)
-                    Dim SelComp As Object = SelObject
-                    Dim CModel As Object = SelComp.GetModelDoc
+                    Dim CModel As Object = SelObject.GetModelDoc
 
                     ''2  bool = object.SetMaterialPropertyName2(config,database,name)
 
-                    CModel.SetMaterialPropertyName2(VarConfigs(i), NewMat(i), AfVarMat(i))
+                    CModel.SetMaterialPropertyName2(VarConfigs(i), plist(i), AfVarMat(i))
                     swModel.ClearSelection()
                 Next
                 ''Close、Modelを閉じGUI消去。
@@ -832,9 +798,7 @@ Public Class Form5
     ''' </summary>
     Private Sub ComboBox1_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboBox1.SelectedIndexChanged
         Dim lines As String
-        Dim lines_list As String
         Dim line_to_find As Integer
-        Dim sStartInPos As Integer
         Dim iMatName As Integer
         Dim iLen As Integer
         Dim List As New ArrayList
@@ -866,7 +830,6 @@ Public Class Form5
 
         ''1.材料よりも行数が多いmaterDBの材料を取得
 
-        Dim Array_Mat_initial_Char As New ArrayList
         Dim Mat_Msg As String = "material name="""
 
         ComboBox2.Items.Clear()
@@ -886,8 +849,7 @@ Public Class Form5
                 If line_to_find > 0 Then
                     iMatName = InStr(Mid(line, line_to_find + 1), """")
                     iLen = InStr(Mid(line, line_to_find + 1 + iMatName), """") - 1
-                    Array_Mat_initial_Char.Add(Mid(line, line_to_find + 1 + iMatName, iLen))
-                    ''下記文章で複数の材料名が挟まっていることが判明/Array_Mat_initial_Char
+                    ''下記文章で複数の材料名が挟まっていることが判明
                     ''<MaterialVersion type="string">Version 1.2</MaterialVersion><material name="SUS304-2B" local="0" updated="0" ID="">
 
                     ComboBox2.Items.Add(Mid(line, line_to_find + 1 + iMatName, iLen))
