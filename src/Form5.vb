@@ -62,7 +62,7 @@ Public Class Form5
     ''' Order number written to hidden column 7 for each part row, counting from 0 in visiting
     ''' order.
     ''' </summary>
-    Friend j As Long = 0
+    Friend RowOrder As Long = 0
     ''' <summary>
     ''' Pairs a library's display name with its full path. ToString returns the name, so the combo
     ''' box shows names while Path is read back when applying and saving.
@@ -129,9 +129,8 @@ Public Class Form5
         CheckResult = True
         Dim SWCnt As Integer = 1
 
-        ' The returned number is treated as a count of SLDWORKS processes; anything other than
-        ' exactly one stops the tool.
-        SWCnt = ProcessStop("SLDWORKS")
+        ' Anything other than exactly one SLDWORKS process stops the tool.
+        SWCnt = ProcessCount("SLDWORKS")
         ''複数起動また起動していないときはエラー
         If SWCnt > 1 Or SWCnt <= 0 Then
             MessageBox.Show("このﾏｼﾝで複数 SolidWorksｾｸｼｮﾝが起動されています。" & vbCrLf & _
@@ -208,14 +207,14 @@ Public Class Form5
 
             With DataGridView1
                 ''列の設定
-                Dim cmbcName As DataGridViewCheckBoxColumn = New DataGridViewCheckBoxColumn
-                cmbcName.ThreeState = True
-                cmbcName.HeaderText = ""
-                cmbcName.Name = "Checkbox"
+                Dim checkBoxColumn As DataGridViewCheckBoxColumn = New DataGridViewCheckBoxColumn
+                checkBoxColumn.ThreeState = True
+                checkBoxColumn.HeaderText = ""
+                checkBoxColumn.Name = "Checkbox"
                 ''すべての列を削除
                 .Columns.Clear()
                 ''3StateのCheckbox
-                .Columns.Add(cmbcName)
+                .Columns.Add(checkBoxColumn)
                 .Columns.Add("Name", "部品名")
                 .Columns.Add("Config", "ｺﾝﾌｨｷﾞｭﾚｰｼｮﾝ名")
                 .Columns.Add("Material", "材料名")
@@ -278,18 +277,18 @@ Public Class Form5
             ''iniファイル指定
             iniFile = AppPath & "\Setup.ini"
 
-            Dim CcList As New System.Text.StringBuilder(1024)
+            Dim SavedDBPath As New System.Text.StringBuilder(1024)
 
             ' An empty DataBasePath, or one whose file no longer exists, falls back to the first
             ' database SOLIDWORKS reports. The buffer holds up to 1024 characters.
-            GetPrivateProfileString("MaterialDialog", "DataBasePath", "", CcList, CcList.Capacity, iniFile)
-            If CcList.ToString = "" OrElse Not System.IO.File.Exists(CcList.ToString) Then
+            GetPrivateProfileString("MaterialDialog", "DataBasePath", "", SavedDBPath, SavedDBPath.Capacity, iniFile)
+            If SavedDBPath.ToString = "" OrElse Not System.IO.File.Exists(SavedDBPath.ToString) Then
                 MyDBName = System.IO.Path.GetFileNameWithoutExtension(vMatDBarr(0))
                 MyDBPath = vMatDBarr(0)
             Else
                 ''iniファイルに格納されたsldmaterのパスを取得
-                MyDBName = System.IO.Path.GetFileNameWithoutExtension(CcList.ToString)
-                MyDBPath = CcList.ToString
+                MyDBName = System.IO.Path.GetFileNameWithoutExtension(SavedDBPath.ToString)
+                MyDBPath = SavedDBPath.ToString
             End If
         Catch ex As Exception
         End Try
@@ -322,12 +321,12 @@ Public Class Form5
         Next
 
         ''2.追記 ComboBox1の重複チェック
-        Dim t As New HashSet(Of String)()
+        Dim DBNames As New HashSet(Of String)()
 
         ' Names are file names without extension. Two libraries with the same file name in
         ' different folders therefore stop the tool, even though their paths differ.
         For j As Integer = 0 To ComboBox1.Items.Count - 1
-            If Not t.Add(DirectCast(ComboBox1.Items(j), ComboBoxItem).Name) Then
+            If Not DBNames.Add(DirectCast(ComboBox1.Items(j), ComboBoxItem).Name) Then
                 MessageBox.Show("同名の材料データベースが複数検出されたため起動を中止します", "アセンブリ属性編集", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 CheckResult = False
                 Return
@@ -512,9 +511,9 @@ Public Class Form5
                         ' again as the before-change copy, no library yet, and the order number.
                         .Rows.Add(New String() {0, Path.GetFileName(swChildComp.GetPathName), _
                         swChildComp.ReferencedConfiguration, Mat, swChildComp.GetSelectByIDString, Mat, _
-                        Nothing, j})
+                        Nothing, RowOrder})
                     End With
-                    j = j + 1
+                    RowOrder = RowOrder + 1
                 End If
             Else
             End If
@@ -552,8 +551,8 @@ Public Class Form5
             '列ヘッダの高さを25.
             DataGridView1.ColumnHeadersHeight = 25
             '列がチェックボックスの列であるか判定
-            Dim checkColumn As DataGridView = sender
-            If checkColumn.Columns(e.ColumnIndex).Name = "Checkbox" Then
+            Dim grid As DataGridView = sender
+            If grid.Columns(e.ColumnIndex).Name = "Checkbox" Then
 
                 'セルのチェックボックス判定
                 If DataGridView1(e.ColumnIndex, e.RowIndex).Value = True Then
@@ -676,12 +675,12 @@ Public Class Form5
         Dim AfVarMat As New ArrayList
         Dim VarName As String = Nothing
         Dim occName As String = Nothing
-        Dim occName2 As String = Nothing
+        Dim occConfig As String = Nothing
         Dim matDatabase As String = Nothing
         Dim VarNames As New ArrayList
         Dim VarConfigs As New ArrayList
         Dim SelectByIDStr As New ArrayList
-        Dim plist As New Generic.List(Of String)
+        Dim matDatabases As New Generic.List(Of String)
         Dim My_msg As Integer
         Dim msgListString As String = Nothing
         Try
@@ -696,20 +695,20 @@ Public Class Form5
                     VarMat = DataGridView1.Rows(i).Cells(3).Value
                     If VarMat <> DataGridView1.Rows(i).Cells(5).Value Then ''変更後と変更前に差分があった場合
                         occName = DataGridView1.Rows(i).Cells(1).Value
-                        occName2 = DataGridView1.Rows(i).Cells(2).Value
+                        occConfig = DataGridView1.Rows(i).Cells(2).Value
                         VarMat = DataGridView1.Rows(i).Cells(3).Value
                         matDatabase = DataGridView1.Rows(i).Cells(6).Value
                         VarNames.Add(occName)
-                        VarConfigs.Add(occName2)
+                        VarConfigs.Add(occConfig)
                         AfVarMat.Add(VarMat)
-                        plist.Add(matDatabase)
+                        matDatabases.Add(matDatabase)
                         SelectByIDStr.Add(DataGridView1.Rows(i).Cells(4).Value)
 
                         msgListString = msgListString + occName + " = " + VarMat + vbCrLf
                         ''メインプログラムからgetselectobject6で取れる。
                         ''Sldworksのモデルからこれは取ることは出来ない。
                         occName = Nothing
-                        occName2 = Nothing
+                        occConfig = Nothing
                         VarMat = Nothing
                         matDatabase = Nothing
                     End If
@@ -758,7 +757,7 @@ Public Class Form5
 
                     ''2  bool = object.SetMaterialPropertyName2(config,database,name)
 
-                    CModel.SetMaterialPropertyName2(VarConfigs(i), plist(i), AfVarMat(i))
+                    CModel.SetMaterialPropertyName2(VarConfigs(i), matDatabases(i), AfVarMat(i))
                     swModel.ClearSelection()
                 Next
                 ''Close、Modelを閉じGUI消去。
@@ -830,7 +829,7 @@ Public Class Form5
 
         ''1.材料よりも行数が多いmaterDBの材料を取得
 
-        Dim Mat_Msg As String = "material name="""
+        Dim Mat_Marker As String = "material name="""
 
         ComboBox2.Items.Clear()
 
@@ -840,7 +839,7 @@ Public Class Form5
                 ''1.インスタンス・Comboboxでの選択回数分めぐる処理を行うとコンボボックスの開始が負の数を表示する
                 ''もう一度正しいComboboxを選択すると正しいComboboxの項目が追加される。
                 ''上記の挙動防止のためのIF文
-                line_to_find = line.IndexOf(Mat_Msg)
+                line_to_find = line.IndexOf(Mat_Marker)
                 ' Only matches past the first character are taken; IndexOf gives -1 when the
                 ' marker is absent. Example: for <material name="SUS304-2B" local="0" with the
                 ' marker at 0-based position p, the first quote inside material name=" is

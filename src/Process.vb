@@ -1,9 +1,9 @@
 Public Module Process
 
     ''' <summary>
-    ''' The number of running processes named ProcessName. It stops none.
+    ''' The number of running processes named ProcessName.
     ''' </summary>
-    Public Function ProcessStop(ByVal ProcessName As String) As Integer
+    Public Function ProcessCount(ByVal ProcessName As String) As Integer
         Return System.Diagnostics.Process.GetProcessesByName(ProcessName).Length
     End Function
 
