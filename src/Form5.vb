@@ -254,7 +254,7 @@ Public Class Form5
         End Try
 
 
-        ''0.swApp等の初期設定
+        ''swApp等の初期設定
 
         swApp = Ckit.swApplication
         ''材料DBが見つかりません。SolidWorksを再インストールして下さい！
@@ -268,7 +268,7 @@ Public Class Form5
             Exit Sub
         End If
 
-        '0.sldmaterのデフォルトを表示する
+        'sldmaterのデフォルトを表示する
 
         Try
             ''app.exeのパスの取得
@@ -300,7 +300,7 @@ Public Class Form5
         End If
 
         ''----------------------------------------------------------
-        ''2. オプションレジストの項目に"追記"分を格納
+        ''オプションレジストの項目に"追記"分を格納
         OptionFileLoc = swApp.GetUserPreferenceStringValue( _
         swUserPreferenceStringValue_e.swFileLocationsMaterialDatabases)
 
@@ -312,7 +312,7 @@ Public Class Form5
         End If
 
 
-        ''3. 材料DBと、オプションレジストの追記分を表示する
+        ''材料DBと、オプションレジストの追記分を表示する
         For Each vMatDB In vMatDBarr
             If UCase(MyDBPath) <> UCase(vMatDB) Then
                 ComboBox1.Items.Add(New ComboBoxItem(System.IO.Path.GetFileNameWithoutExtension(vMatDB), vMatDB))
@@ -320,7 +320,7 @@ Public Class Form5
 
         Next
 
-        ''2.追記 ComboBox1の重複チェック
+        ''ComboBox1の重複チェック
         Dim DBNames As New HashSet(Of String)()
 
         ' Names are file names without extension. Two libraries with the same file name in
@@ -333,12 +333,12 @@ Public Class Form5
             End If
         Next j
 
-        ''1.コンボボックスの初期値はデフォルトにする。
+        ''コンボボックスの初期値はデフォルトにする。
         ComboBox1.Text = ComboBox1.Items(0).ToString
 
-        ''5.選択項目の部品を表示
+        ''選択項目の部品を表示
         '' -----------------------アセンブリ判定-------------------
-        ''追記6.FM-Configuration
+        ''FM-Configuration
 
         swModel = swApp.ActiveDoc
         swFeatMgr = swModel.FeatureManager
@@ -533,7 +533,7 @@ Public Class Form5
 
         TraverseFeatures(swFeat, nLevel, Mat, swConf)
 
-        '追記20200407 ここでマテリアルっぽいフィーチャーは弾けない。
+        'ここでマテリアルっぽいフィーチャーは弾けない。
         ''traverseでフィーチャーを引きうけてそこから絞る。
 
     End Sub
@@ -667,7 +667,7 @@ Public Class Form5
 
         ''------------------------------------------------------------------------------
 
-        ''追記/選択された部品を適用した部品に適用する。
+        ''選択された部品を適用した部品に適用する。
         ''swModelのチェックボックス欄に選択行のマテリアルの情報を適用する
         ''ユーザーに一連の処理を行う旨のMsg(OK)をだす。
         Dim CheckField As Boolean = False
@@ -755,7 +755,7 @@ Public Class Form5
                     Dim SelObject As Object = swSelMgr.GetSelectedObject6(1, -1)
                     Dim CModel As Object = SelObject.GetModelDoc
 
-                    ''2  bool = object.SetMaterialPropertyName2(config,database,name)
+                    ''bool = object.SetMaterialPropertyName2(config,database,name)
 
                     CModel.SetMaterialPropertyName2(VarConfigs(i), matDatabases(i), AfVarMat(i))
                     swModel.ClearSelection()
@@ -827,7 +827,7 @@ Public Class Form5
         End Using
         lines = Nothing
 
-        ''1.材料よりも行数が多いmaterDBの材料を取得
+        ''材料よりも行数が多いmaterDBの材料を取得
 
         Dim Mat_Marker As String = "material name="""
 
@@ -836,7 +836,7 @@ Public Class Form5
         For Each line As Object In List
             If (line = vbNullChar) Or (line = Nothing) Then
             Else
-                ''1.インスタンス・Comboboxでの選択回数分めぐる処理を行うとコンボボックスの開始が負の数を表示する
+                ''インスタンス・Comboboxでの選択回数分めぐる処理を行うとコンボボックスの開始が負の数を表示する
                 ''もう一度正しいComboboxを選択すると正しいComboboxの項目が追加される。
                 ''上記の挙動防止のためのIF文
                 line_to_find = line.IndexOf(Mat_Marker)
